@@ -67,35 +67,35 @@ Public Class frmMain
 
 
                         Select Case myStuff.GetCell(x, y).GetStuff
-                            Case CWorld.CStuff.eStuff.eSand
+                            Case mdlMain.Stuffs.SAND
                                 c = Color.Yellow
-                            Case CWorld.CStuff.eStuff.eBrick
+                            Case mdlMain.Stuffs.BRICK
                                 c = Color.Gray
-                            Case CWorld.CStuff.eStuff.eWater
+                            Case mdlMain.Stuffs.WATER
                                 c = Color.Blue
-                            Case CWorld.CStuff.eStuff.ePlant
+                            Case mdlMain.Stuffs.PLANT
                                 c = Color.Green
-                            Case CWorld.CStuff.eStuff.eFire1
+                            Case mdlMain.Stuffs.FIRE
                                 c = Color.Red
-                            Case CWorld.CStuff.eStuff.eOil
+                            Case mdlMain.Stuffs.OIL
                                 c = Color.FromArgb(140, 0, 140)
-                            Case CWorld.CStuff.eStuff.eSaltWater
+                            Case mdlMain.Stuffs.SALTWATER
                                 c = Color.FromArgb(100, 100, 255)
-                            Case CWorld.CStuff.eStuff.eSalt
+                            Case mdlMain.Stuffs.SALT
                                 c = Color.White
-                            Case CWorld.CStuff.eStuff.eWood
+                            Case mdlMain.Stuffs.WOOD
                                 c = Color.Brown
-                            Case CWorld.CStuff.eStuff.eWaterSpout
+                            Case mdlMain.Stuffs.WATERSPOUT
                                 c = Color.FromArgb(100, 100, 150)
-                            Case CWorld.CStuff.eStuff.eOilSpout
+                            Case mdlMain.Stuffs.OILSPOUT
                                 c = Color.FromArgb(150, 90, 150)
-                            Case CWorld.CStuff.eStuff.eTorch
+                            Case mdlMain.Stuffs.TORCH
                                 c = Color.FromArgb(180, 160, 130)
-                            Case CWorld.CStuff.eStuff.eWoodDust
+                            Case mdlMain.Stuffs.WOODDUST
                                 c = Color.BurlyWood
-                            Case CWorld.CStuff.eStuff.eSkrolly
+                            Case mdlMain.Stuffs.SKROLLY
                                 c = Color.Violet
-                            Case CWorld.CStuff.eStuff.eMold
+                            Case mdlMain.Stuffs.MOLD
                                 c = Color.GreenYellow
                             Case Else
                                 c = Color.Black
