@@ -132,10 +132,10 @@ Public Class frmMain
 
             If myMouseDown = False Then Exit Sub
 
-            ' Division here is floating point and the assignment rounds rather than truncates. At
-            ' scale 5, e.X 12 gives cell 2 but 13 gives cell 3.
-            Dim x As Integer = e.X / myScale
-            Dim y As Integer = e.Y / myScale
+            ' Integer division gives the cell that Draw puts under the pointer. At scale 5, pixels
+            ' 10 to 14 give cell 2.
+            Dim x As Integer = e.X \ myScale
+            Dim y As Integer = e.Y \ myScale
 
             ' The brush is a square of 2 * width + 1 cells, so width 2 paints 5 x 5 and width 0
             ' paints one cell. InBounds clips it at the edges.

@@ -70,6 +70,22 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub ClickPaintsTheCellUnderThePointer()
+        Dim form As New TestForm
+        form.Show()
+        Try
+            form.lstStuff.SelectedIndex = mdlMain.Stuffs.BRICK
+            form.txtDrawWidth.Value = 0
+            form.ClickAt(13, 13)
+
+            Assert.Equal(mdlMain.Stuffs.BRICK, Cell(form, 2, 2))
+            Assert.Equal(mdlMain.Stuffs.AIR, Cell(form, 3, 3))
+        Finally
+            form.StopAndClose()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ResizeStartsAFreshWorld()
         Dim form As New TestForm
         form.Show()
