@@ -44,62 +44,62 @@ Public Class FormTests
         Return False
     End Function
 
-    <Fact>
-    Public Sub PaintAndDraw()
+    ''' <summary>Shows the form with Brick picked, runs Body and stops the worker.</summary>
+    Private Shared Sub WithBrickPicked(Body As Action(Of TestForm))
         Dim form As New TestForm
         form.Show()
         Try
             form.lstStuff.SelectedIndex = mdlMain.Stuffs.BRICK
-            form.ClickAt(52, 52)
-
-            For x As Integer = 7 To 13
-                For y As Integer = 7 To 13
-                    Dim inBrush As Boolean = x >= 8 And x <= 12 And y >= 8 And y <= 12
-                    Assert.Equal(If(inBrush, mdlMain.Stuffs.BRICK, mdlMain.Stuffs.AIR), Cell(form, x, y))
-                Next
-            Next
-            Assert.True(DrawnAs(form, 52, 52, Color.Gray))
-
-            form.lstStuff.SelectedIndex = mdlMain.Stuffs.AIR
-            form.ClickAt(52, 52)
-            Assert.Equal(mdlMain.Stuffs.AIR, Cell(form, 10, 10))
-            Assert.True(DrawnAs(form, 52, 52, Color.Black))
+            Body(form)
         Finally
             form.StopAndClose()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub PaintAndDraw()
+        WithBrickPicked(
+            Sub(form)
+                form.ClickAt(52, 52)
+
+                For x As Integer = 7 To 13
+                    For y As Integer = 7 To 13
+                        Dim inBrush As Boolean = x >= 8 And x <= 12 And y >= 8 And y <= 12
+                        Assert.Equal(If(inBrush, mdlMain.Stuffs.BRICK, mdlMain.Stuffs.AIR), Cell(form, x, y))
+                    Next
+                Next
+                Assert.True(DrawnAs(form, 52, 52, Color.Gray))
+
+                form.lstStuff.SelectedIndex = mdlMain.Stuffs.AIR
+                form.ClickAt(52, 52)
+                Assert.Equal(mdlMain.Stuffs.AIR, Cell(form, 10, 10))
+                Assert.True(DrawnAs(form, 52, 52, Color.Black))
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub ClickPaintsTheCellUnderThePointer()
-        Dim form As New TestForm
-        form.Show()
-        Try
-            form.lstStuff.SelectedIndex = mdlMain.Stuffs.BRICK
-            form.txtDrawWidth.Value = 0
-            form.ClickAt(13, 13)
+        WithBrickPicked(
+            Sub(form)
+                form.txtDrawWidth.Value = 0
+                form.ClickAt(13, 13)
 
-            Assert.Equal(mdlMain.Stuffs.BRICK, Cell(form, 2, 2))
-            Assert.Equal(mdlMain.Stuffs.AIR, Cell(form, 3, 3))
-        Finally
-            form.StopAndClose()
-        End Try
+                Assert.Equal(mdlMain.Stuffs.BRICK, Cell(form, 2, 2))
+                Assert.Equal(mdlMain.Stuffs.AIR, Cell(form, 3, 3))
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub ResizeStartsAFreshWorld()
-        Dim form As New TestForm
-        form.Show()
-        Try
-            form.lstStuff.SelectedIndex = mdlMain.Stuffs.BRICK
-            form.ClickAt(52, 52)
-            form.ClientSize = New Size(200, 100)
+        WithBrickPicked(
+            Sub(form)
+                form.ClickAt(52, 52)
+                form.ClientSize = New Size(200, 100)
 
-            Dim world As CWorld = form.Field("myStuff")
-            Assert.Equal(38, world.GetWidth())
-            Assert.Equal(18, world.GetHeight())
-            Assert.Equal(mdlMain.Stuffs.AIR, Cell(form, 10, 10))
-        Finally
-            form.StopAndClose()
-        End Try
+                Dim world As CWorld = form.Field("myStuff")
+                Assert.Equal(38, world.GetWidth())
+                Assert.Equal(18, world.GetHeight())
+                Assert.Equal(mdlMain.Stuffs.AIR, Cell(form, 10, 10))
+            End Sub)
     End Sub
 End Class
