@@ -309,6 +309,9 @@ Public Class CCreature
             If myWorld.GetCell(i, myCell.GetY()).GetStuff() <> mdlMain.Stuffs.AIR Then Exit For
         Next
 
+        ' A scan that meets only AIR ends one past its last cell, so it steps back to that cell.
+        If i = myCell.GetX() + Amount + separation Then i -= separation
+
         ' Leaving at an edge puts i one past it. For example, from x = 10 looking left, clear AIR
         ' ends with i = -1, so column 0 is read. That cell is already known to be AIR, so pleasure
         ' is unchanged.

@@ -41,9 +41,11 @@ Public Class frmMain
     End Sub
     Public Sub DoStuff()
 
-        SyncLock myStuff
+        ' Form1_Resize may replace myStuff meanwhile, so the world that is locked is the one ticked.
+        Dim world As CWorld = myStuff
+        SyncLock world
 
-            myStuff.Tick(txtSpeed.Value)
+            world.Tick(txtSpeed.Value)
 
         End SyncLock
     End Sub
@@ -109,7 +111,9 @@ Public Class frmMain
                             Else
                                 ' Each cell is a myScale square. At scale 5, cell (3, 2) covers
                                 ' pixels 15-19 across and 10-14 down.
-                                myBackBufferGraphics.FillRectangle(New System.Drawing.SolidBrush(c), x * myScale, y * myScale, myScale, myScale)
+                                Using brush As New System.Drawing.SolidBrush(c)
+                                    myBackBufferGraphics.FillRectangle(brush, x * myScale, y * myScale, myScale, myScale)
+                                End Using
                             End If
                         End If
 
@@ -174,11 +178,14 @@ Public Class frmMain
             ' a zero-sized Bitmap, which throws.
             If Me.WindowState = FormWindowState.Minimized Then Exit Sub
 
+            If myGraphics IsNot Nothing Then myGraphics.Dispose()
             myGraphics = Me.CreateGraphics
             ' Each resize starts a fresh, empty world. At the default 480 x 421 client size and
             ' scale 5 this passes 95 and 83.
             myStuff = New CWorld(Math.Floor(Me.ClientSize.Width / myScale) - 1, Math.Floor(Me.ClientSize.Height / myScale) - 1)
 
+            If myBackBufferGraphics IsNot Nothing Then myBackBufferGraphics.Dispose()
+            If myBackBuffer IsNot Nothing Then myBackBuffer.Dispose()
             myBackBuffer = New Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
             myBackBufferGraphics = Graphics.FromImage(myBackBuffer)
         End SyncLock
