@@ -37,8 +37,8 @@ Public Class CCreature
         ' Random.Next() is never negative, so the limit is redrawn each tick between 500 and 999.
         ' Past 500 ticks unfed, death grows likelier every tick, and after 999 it is certain.
         If myLastAte > (500 + myRandom.Next() Mod 500) Then
-            ' 0 is AIR. SetStuff drops this creature from the cell.
-            myCell.SetStuff(0, True)
+            ' SetStuff drops this creature from the cell.
+            myCell.SetStuff(mdlMain.Stuffs.AIR, True)
         Else
             DumbAI()
         End If
@@ -221,7 +221,7 @@ Public Class CCreature
             Dim cell As CWorld.CStuff = myWorld.GetCell(X, Y)
 
             If cell.GetStuff() = mdlMain.Stuffs.PLANT Or cell.GetStuff() = mdlMain.Stuffs.MOLD Then
-                cell.SetStuff(0, True)
+                cell.SetStuff(mdlMain.Stuffs.AIR, True)
 
                 StorePleasure = 2
                 myLastAte = 0

@@ -5,8 +5,7 @@ Module mdlMain
     Public Brain As New Sand2.CBrain(50)
 
     ''' <summary>
-    ''' CStuff stores these Byte values. Creature code clears cells with the literal 0, so AIR must
-    ''' stay 0.
+    ''' CStuff stores these Byte values.
     ''' </summary>
     Public Enum Stuffs As Byte
         AIR = 0
