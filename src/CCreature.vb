@@ -46,8 +46,7 @@ Public Class CCreature
 
     Public Sub DumbAI()
         ' Falling uses up the whole turn. Fall returns Nothing only when the creature stayed put.
-        Dim falledCell As CWorld.CStuff = myWorld.Fall(myCell.GetX(), myCell.GetY())
-        If falledCell IsNot Nothing Then Return
+        If myWorld.Fall(myCell.GetX(), myCell.GetY()) IsNot Nothing Then Return
 
         ' These values are shared by the jump, eat and breed steps of this turn. Nothing here
         ' reads them afterward.
