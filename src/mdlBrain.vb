@@ -243,17 +243,17 @@ Public Class CActionList
         If Count() > 0 Then myList.RemoveAt(0)
     End Sub
     Public Function GetPleasure() As Integer
-        Dim num As Integer = 0
+        Dim total As Integer = 0
         For i As Integer = 0 To myList.Count - 1
-            num += Me.GetItem(i).GetPleasure
+            total += Me.GetItem(i).GetPleasure
         Next i
-        Return num
+        Return total
     End Function
     Public Function GetItem(ByVal Index As Integer) As CActionRecord
         Return myList.Item(Index)
     End Function
-    Public Function GetAction(ByVal IncrementStep As Integer) As CAction
-        Return Me.GetItem(IncrementStep).GetAction
+    Public Function GetAction(ByVal Index As Integer) As CAction
+        Return Me.GetItem(Index).GetAction
     End Function
     Public Function Similar(ByRef Another As CActionList) As Boolean
         ' Compares from the last records backwards over the shorter length, so an empty list is
