@@ -297,19 +297,19 @@ Public Class CCreature
     ''' at the edge. Only the cell where the scan stopped is classified.
     ''' </summary>
     Public Sub LookDirection(ByVal Amount As Int32, ByRef StoreInformation As Object, ByRef StorePleasure As Int32)
-        Dim separation As Int32 = 1
+        Dim direction As Int32 = 1
 
-        If Amount < 0 Then separation = -1
+        If Amount < 0 Then direction = -1
 
         Dim i As Int32
 
-        For i = myCell.GetX() + separation To myCell.GetX() + Amount Step separation
+        For i = myCell.GetX() + direction To myCell.GetX() + Amount Step direction
             If Not myWorld.InBounds(i, myCell.GetY()) Then Exit For
             If myWorld.GetCell(i, myCell.GetY()).GetStuff() <> mdlMain.Stuffs.AIR Then Exit For
         Next
 
         ' A scan that meets only AIR ends one past its last cell, so it steps back to that cell.
-        If i = myCell.GetX() + Amount + separation Then i -= separation
+        If i = myCell.GetX() + Amount + direction Then i -= direction
 
         ' Leaving at an edge puts i one past it. For example, from x = 10 looking left, clear AIR
         ' ends with i = -1, so column 0 is read. That cell is already known to be AIR, so pleasure

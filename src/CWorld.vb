@@ -167,17 +167,17 @@ Partial Public Class CWorld
         ''' creatures survive and none are created.
         ''' </summary>
         Public Sub Swap(ByRef Another As CStuff, ByVal TickIt As Boolean)
-            Dim cStuff As Byte = myStuff
-            Dim cTick As Int32 = myTick
-            Dim cCreature As CCreature = myCreature
+            Dim oldStuff As Byte = myStuff
+            Dim oldTick As Int32 = myTick
+            Dim oldCreature As CCreature = myCreature
 
             myStuff = Another.myStuff
             myTick = Another.myTick
             myCreature = Another.myCreature
 
-            Another.myStuff = cStuff
-            Another.myTick = cTick
-            Another.myCreature = cCreature
+            Another.myStuff = oldStuff
+            Another.myTick = oldTick
+            Another.myCreature = oldCreature
 
             If TickIt Then
                 Tick()
